@@ -1,0 +1,26 @@
+using System;
+
+namespace SimpleFMMatrix.DataStructures
+{
+    [Serializable]
+    public class Envelope
+    {
+        internal EnvelopePhase attack;
+        internal EnvelopePhase decay;
+        internal EnvelopePhase release;
+        internal double ae;
+        public double KeyOnLevel
+        {
+            get { return this.ae; }
+            set { this.ae = value; }
+        }
+
+        /// <summary>
+        /// True once t exceeds the release duration.
+        /// </summary>
+        public bool IsReleased(double t)
+        {
+            return t > this.release.ac;
+        }
+    }
+}

@@ -1,0 +1,84 @@
+using System;
+using System.Collections.Generic;
+using MathNet.Numerics.IntegralTransforms;
+using MathNet.Numerics.IntegralTransforms.Algorithms;
+using Microsoft.FSharp.Collections;
+using Microsoft.FSharp.Core;
+using NAudio.Wave;
+
+namespace SimpleFMMatrix.DataStructures
+{
+    [Serializable]
+    public class FMMatrix : FMMatrixBase
+    {
+        internal Operator[] operators;
+
+        internal int[,] modIndices;
+
+        internal int[] outputLevels;
+
+        internal FMWaveSeq waveseq;
+        public override Operator[] Operators {get { return this.operators; }}
+
+        public override int[,] ModIndices { get { return this.modIndices; } }
+
+        public override int[] OutputLevels { get { return this.outputLevels; } }
+
+        public IWaveProvider WaveProvider { get { return this.waveseq; } }
+
+        public FMNote Play(double f0)
+        {
+            return this.waveseq.Play(f0);
+        }
+
+        public IEnumerable<FMNote> AllPlayingNotes
+        {
+            get
+            {
+                return this.waveseq.AllNotes;
+            }
+        }
+
+        public List<double> PreviewWaveForm()
+        {
+            const int FRAMERATE = 44100;
+            const int SAMPLES_PER_PERIOD = 128;
+            // 44100/128 Hz makes one period span 128 samples, so 256 samples show two periods.
+            var c = new FMWaveFormVisualizer(FRAMERATE/((double) SAMPLES_PER_PERIOD), this);
+            return c.GetSamples(256);
+        }
+
+        public double[] PreviewSpectrum()
+        {
+            const int FRAMERATE = 44100;
+            const int SAMPLE_TIME = 512;
+            const double NUM_OCCURENCES = 16;
+
+            // 16/512 × 44100 Hz puts exactly 16 periods in 512 samples, so the fundamental falls
+            // on FFT bin 16.
+            var c = new FMWaveFormVisualizer(NUM_OCCURENCES/SAMPLE_TIME*FRAMERATE, this);
+
+            var e = new DiscreteFourierTransform();
+
+            // The first block is discarded so the attack transient stays out of the analysed
+            // block.
+            c.GetSamples(512);
+            var h = c.GetSamples(512);
+
+            var i =
+                ArrayModule.OfSeq(
+                    SeqModule.Map(FSharpFunc<double, System.Numerics.Complex>.FromConverter(
+                        v0 => new System.Numerics.Complex(v0, ((double) 0))), h));
+
+            e.Radix2Forward(i, FourierOptions.Default);
+
+            // Skips the DC bin and keeps 256 bins, half of the 512-point transform.
+            return
+                SeqModule.ToArray(
+                    SeqModule.Map(FSharpFunc<System.Numerics.Complex, double>.FromConverter(
+                        c0 => Math.Sqrt(c0.Magnitude/NUM_OCCURENCES)
+                        ),
+                        SeqModule.Take(256, SeqModule.Skip(1, SeqModule.OfArray(i)))));
+        }
+    }
+}

@@ -1,0 +1,21 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using Microsoft.FSharp.Collections;
+using Microsoft.FSharp.Core;
+
+namespace SimpleFMMatrix.DataStructures
+{
+    [Serializable]
+    public class FMWaveFormVisualizer: FMNote
+    {
+        /// <summary>
+        /// Each call advances the note's time, so consecutive calls return consecutive samples.
+        /// </summary>
+        public List<double> GetSamples(int count)
+        {
+            return SeqModule.Initialize(count, FSharpFunc<int, double>.FromConverter(
+                    obj => this.Next())).ToList();
+        }
+    }
+}

@@ -1,0 +1,84 @@
+using System;
+using Microsoft.FSharp.Core;
+
+namespace SimpleFMMatrix.DataStructures
+{
+    [Serializable]
+    public class LookUpTable
+    {
+        internal int intervalcount;
+
+        internal double[] table;
+
+        internal double z;
+        public double MinT
+        {
+            get { return this.z; }
+            set { this.z = value; }
+        }
+
+        internal double aa;
+        public double MaxT
+        {
+            get { return this.aa; }
+            set { this.aa = value; }
+        }
+
+        /// <summary>
+        /// Fills intervalcount + 1 entries, sampling x at each index 0..intervalcount, so the last
+        /// entry matches MaxT.
+        /// </summary>
+        public void Update(FSharpFunc<int, double> x)
+        {
+            var t = this;
+            var c = this.intervalcount + 1;
+
+            if (c < 0)
+            {
+                throw new ArgumentException(LanguagePrimitives.ErrorStrings.InputMustBeNonNegativeString, "count");
+            }
+
+            var e = new double[c];
+            var h = t;
+
+            var i = c - 1;
+            for (var n = 0; n <= i; n = n + 1)
+            {
+                e[n] = x.Invoke(n);
+            }
+
+            h.table = e;
+        }
+
+        /// <summary>
+        /// Linear interpolation between table entries; inputs outside [MinT, MaxT] clamp to the end
+        /// entries.
+        /// </summary>
+        public double LookUp(double t)
+        {
+            if (t >= this.aa)
+            {
+                return this.table[this.intervalcount];
+            }
+
+            if (t <= this.z)
+            {
+                return this.table[0];
+            }
+
+            // Fractional index into the table. Example: MinT 0, MaxT 10, intervalcount 5 gives t =
+            // 3 → 1.5, blending entries 1 and 2 equally.
+            var c = (t - this.z) / ((this.aa - this.z) / this.intervalcount);
+            var e = Math.Floor(c);
+            var h = Math.Ceiling(c);
+
+            // On an exact grid point both weights would be zero, so return the entry directly.
+            if (e == h)
+            {
+                return this.table[(int) e];
+            }
+
+            return ((h - c) * this.table[(int) e]) + ((c - e) * this.table[(int) h]);
+        }
+    }
+}
