@@ -1,3 +1,4 @@
+using System;
 using System.Windows;
 using SimpleFMMatrix.DataStructures;
 
@@ -29,6 +30,16 @@ namespace SimpleFMMatrix.ViewModel {
         public string OperatorName {
             get { return (string)GetValue(OperatorNameProperty); }
             set { SetValue(OperatorNameProperty, value); }
+        }
+
+        /// <summary>
+        /// Each change writes the new index into ModIndices[i, j], then refreshes the preview; the
+        /// cell is named after operator i, its carrier.
+        /// </summary>
+        internal ModulationIndexVM(FMMatrix matrix, int i, int j, Action updatePreview)
+            : base(matrix.ModIndices[i, j], (o, n) => { matrix.ModIndices[i, j] = n; updatePreview(); }) {
+            this.IsSelfFeedBack = i == j;
+            this.OperatorName = ((char)('A' + i)).ToString();
         }
     }
 }

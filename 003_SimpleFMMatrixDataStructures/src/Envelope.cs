@@ -8,6 +8,9 @@ namespace SimpleFMMatrix.DataStructures
         internal EnvelopePhase attack;
         internal EnvelopePhase decay;
         internal EnvelopePhase release;
+        public EnvelopePhase Attack { get { return this.attack; } }
+        public EnvelopePhase Decay { get { return this.decay; } }
+        public EnvelopePhase Release { get { return this.release; } }
         internal double ae;
         public double KeyOnLevel
         {

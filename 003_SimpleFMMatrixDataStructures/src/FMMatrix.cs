@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using MathNet.Numerics.IntegralTransforms;
-using MathNet.Numerics.IntegralTransforms.Algorithms;
 using Microsoft.FSharp.Collections;
 using Microsoft.FSharp.Core;
 using NAudio.Wave;
@@ -18,6 +17,36 @@ namespace SimpleFMMatrix.DataStructures
         internal int[] outputLevels;
 
         internal FMWaveSeq waveseq;
+
+        /// <summary>
+        /// The default patch: six operators at ratio 1 with a short attack, and only operator A
+        /// sounding, so a new patch plays a plain sine.
+        /// </summary>
+        public FMMatrix()
+        {
+            this.operators = new Operator[6];
+            for (var i = 0; i < 6; i++)
+            {
+                this.operators[i] = new Operator
+                {
+                    index = i,
+                    af = 1,
+                    ag = 0,
+                    envelope = new Envelope
+                    {
+                        ae = 0,
+                        attack = new EnvelopePhase { ab = 0, ac = 1 / 512.0, ad = 1 },
+                        decay = new EnvelopePhase { ab = 0, ac = 1, ad = 0.5 },
+                        release = new EnvelopePhase { ab = 0, ac = 1, ad = 0 }
+                    }
+                };
+            }
+
+            this.modIndices = new int[6, 6];
+            this.outputLevels = new[] { 1000, 0, 0, 0, 0, 0 };
+            this.waveseq = new FMWaveSeq(this);
+        }
+
         public override Operator[] Operators {get { return this.operators; }}
 
         public override int[,] ModIndices { get { return this.modIndices; } }
@@ -58,8 +87,6 @@ namespace SimpleFMMatrix.DataStructures
             // on FFT bin 16.
             var c = new FMWaveFormVisualizer(NUM_OCCURENCES/SAMPLE_TIME*FRAMERATE, this);
 
-            var e = new DiscreteFourierTransform();
-
             // The first block is discarded so the attack transient stays out of the analysed
             // block.
             c.GetSamples(512);
@@ -70,7 +97,7 @@ namespace SimpleFMMatrix.DataStructures
                     SeqModule.Map(FSharpFunc<double, System.Numerics.Complex>.FromConverter(
                         v0 => new System.Numerics.Complex(v0, ((double) 0))), h));
 
-            e.Radix2Forward(i, FourierOptions.Default);
+            Fourier.Radix2Forward(i, FourierOptions.Default);
 
             // Skips the DC bin and keeps 256 bins, half of the 512-point transform.
             return

@@ -15,6 +15,15 @@ namespace SimpleFMMatrix.DataStructures
         internal bool releasePhase;
         internal bool noteEnded;
 
+        public FMNote(FMMatrixBase matrix, double f0, double velocity)
+        {
+            this.matrix = matrix;
+            this.f0 = f0;
+            this.velocity = velocity;
+            this.lastX = new double[6];
+            this.keyUpLevels = new double[6];
+        }
+
         /// <summary>
         /// Attack starts at KeyOnLevel, decay starts at the attack end level, then the decay end
         /// level holds until Release.

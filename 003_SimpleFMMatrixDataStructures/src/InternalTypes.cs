@@ -14,6 +14,19 @@ namespace SimpleFMMatrix.DataStructures
         {
             internal WaveFormat format;
 
+            public WaveFormat WaveFormat { get { return this.format; } }
+
+            /// <summary>
+            /// Renders count/4 floats and copies them into buffer as bytes.
+            /// </summary>
+            public int Read(byte[] buffer, int offset, int count)
+            {
+                var c = new float[count / 4];
+                this.Read(c, 0, c.Length);
+                Buffer.BlockCopy(c, 0, buffer, offset, c.Length * 4);
+                return count;
+            }
+
             /// <summary>
             /// Subclasses fill count floats into buffer starting at offset.
             /// </summary>

@@ -10,6 +10,11 @@ namespace SimpleFMMatrix.DataStructures
 
         internal double[] table;
 
+        public LookUpTable(int intervalcount)
+        {
+            this.intervalcount = intervalcount;
+        }
+
         internal double z;
         public double MinT
         {

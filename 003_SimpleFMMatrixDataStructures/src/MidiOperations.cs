@@ -3,11 +3,11 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Numerics;
 using MathNet.Numerics.IntegralTransforms;
-using MathNet.Numerics.IntegralTransforms.Algorithms;
 using Microsoft.FSharp.Collections;
 using Microsoft.FSharp.Control;
 using Microsoft.FSharp.Core;
 using MidiDecoder;
+using NAudio.Midi;
 using NAudio.Wave;
 using SimpleFMMatrix.DataStructures;
 
@@ -30,6 +30,79 @@ public static partial class MidiOperations
         const double V2 = 107/2520.0;
         var vx = ((V1*velocity) + V2);
         return vx*vx*0.1;
+    }
+
+    /// <summary>
+    /// Every note of every track and channel as an OutNote on the matrix, sorted by NoteOnSample,
+    /// paired with the last NoteOffSample.
+    /// </summary>
+    public static Tuple<List<OutNote>, int> Flatten(MIDI midi, FMMatrix matrix)
+    {
+        const double FRAMERATE = 44100;
+        var events = midi.Events;
+
+        // Tempo changes hold for every track; 500000 microseconds a quarter note until the first.
+        var tempos = Enumerable.Range(0, events.Tracks).SelectMany(tr => events[tr]).OfType<TempoEvent>()
+            .OrderBy(ev => ev.AbsoluteTime).ToList();
+
+        Func<long, int> tickToSample = tick =>
+        {
+            var tickMicroseconds = 0.0;
+            var lastTick = 0L;
+            var tempo = 500000.0;
+            foreach (var change in tempos.TakeWhile(ev => ev.AbsoluteTime < tick))
+            {
+                tickMicroseconds += (change.AbsoluteTime - lastTick)*tempo;
+                lastTick = change.AbsoluteTime;
+                tempo = change.MicrosecondsPerQuarterNote;
+            }
+
+            tickMicroseconds += (tick - lastTick)*tempo;
+            return (int) Math.Round(tickMicroseconds/events.DeltaTicksPerQuarterNote/1e6*FRAMERATE);
+        };
+
+        var notes = new List<OutNote>();
+        for (var tr = 0; tr < events.Tracks; tr++)
+        {
+            var track = events[tr];
+            // The notes still on, earliest first; a note-on with velocity 0 counts as a note-off.
+            var open = new List<NoteEvent>();
+            Action<NoteEvent, long> close = (on, offTick) =>
+            {
+                var pitch = (byte) on.NoteNumber;
+                notes.Add(new OutNote(matrix, PitchToFrequency(pitch), VelocityToAmplitude((byte) on.Velocity), pitch)
+                {
+                    NoteOnSample = tickToSample(on.AbsoluteTime),
+                    NoteOffSample = tickToSample(offTick)
+                });
+            };
+
+            foreach (var ev in track.OfType<NoteEvent>())
+            {
+                if (MidiEvent.IsNoteOn(ev))
+                {
+                    open.Add(ev);
+                }
+                else if (MidiEvent.IsNoteOff(ev))
+                {
+                    var on = open.FirstOrDefault(o => o.Channel == ev.Channel && o.NoteNumber == ev.NoteNumber);
+                    if (on != null)
+                    {
+                        open.Remove(on);
+                        close(on, ev.AbsoluteTime);
+                    }
+                }
+            }
+
+            // A note still on at the end of its track ends there.
+            foreach (var on in open)
+            {
+                close(on, track[track.Count - 1].AbsoluteTime);
+            }
+        }
+
+        var sorted = notes.OrderBy(n => n.NoteOnSample).ToList();
+        return Tuple.Create(sorted, sorted.Count == 0 ? 0 : sorted.Max(n => n.NoteOffSample));
     }
 
     public static void ConvertAndWriteToWave(MIDI midi, FMMatrix matrix, string outpath)
@@ -118,6 +191,43 @@ public static partial class MidiOperations
         public int NoteOffSample { get; set; }
 
         public byte Pitch { get { return this.pitch; } }
+
+        public OutNote(FMMatrixBase matrix, double f0, double velocity, byte pitch) : base(matrix, f0, velocity)
+        {
+            this.pitch = pitch;
+        }
+
+        /// <summary>
+        /// Adds the note into slot k of a block that starts at sample blockStart, holding locks[k]:
+        /// nothing before NoteOnSample, released from NoteOffSample on, nothing once ended.
+        /// </summary>
+        public void ReadMonoFloats(float[] cache, object[] locks, int count, int blockStart)
+        {
+            for (var k = 0; k < count; k++)
+            {
+                var sample = blockStart + k;
+                if (sample < this.NoteOnSample)
+                {
+                    continue;
+                }
+
+                if (sample >= this.NoteOffSample)
+                {
+                    this.Release();
+                }
+
+                if (this.noteEnded)
+                {
+                    return;
+                }
+
+                var value = (float) this.Next();
+                lock (locks[k])
+                {
+                    cache[k] += value;
+                }
+            }
+        }
 
         public override string ToString()
         {

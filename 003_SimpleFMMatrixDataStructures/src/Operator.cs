@@ -8,6 +8,7 @@ namespace SimpleFMMatrix.DataStructures
         internal int index;
 
         internal Envelope envelope;
+        public Envelope Envelope { get { return this.envelope; } }
 
         internal double af;
         /// <summary>
