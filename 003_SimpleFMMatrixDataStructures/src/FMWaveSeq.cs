@@ -59,8 +59,10 @@ namespace SimpleFMMatrix.DataStructures
                     }
 
                     buffer[offset + i] = (float) sum;
-                    this.notes.RemoveAll(n => n.noteEnded);
                 }
+
+                // An ended note adds only zeros, so dropping it once a block is soon enough.
+                this.notes.RemoveAll(n => n.noteEnded);
             }
         }
     }
