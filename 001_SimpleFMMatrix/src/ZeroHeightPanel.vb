@@ -19,7 +19,7 @@ Public Class ZeroHeightPanel
 
         ' Only with unbounded width does the panel take the widest child's width.
         Return New Size(Me.Children.Cast(Of UIElement).
-                                    Max(Function(u) u.DesiredSize.Width), 0)
+                                    Select(Function(u) u.DesiredSize.Width).DefaultIfEmpty().Max(), 0)
     End Function
 
     Protected Overrides Function ArrangeOverride(

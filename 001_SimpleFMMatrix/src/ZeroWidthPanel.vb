@@ -19,7 +19,7 @@ Public Class ZeroWidthPanel
 
         ' Only with unbounded height does the panel take the tallest child's height.
         Return New Size(0, Me.Children.Cast(Of UIElement).
-                                    Max(Function(u) u.DesiredSize.Height))
+                                    Select(Function(u) u.DesiredSize.Height).DefaultIfEmpty().Max())
     End Function
 
     Protected Overrides Function ArrangeOverride(
