@@ -65,7 +65,11 @@ namespace SimpleFMMatrix.ViewModel {
                 return;
             }
 
-            MidiOperations.ConvertAndWriteToWave(midi, matrix, saveFileDialog.FileName);
+            try {
+                MidiOperations.ConvertAndWriteToWave(midi, matrix, saveFileDialog.FileName);
+            } catch (Exception ex) {
+                MessageBox.Show(win, "Error writing wave file: \r\n" + ex.Message, "Exception", MessageBoxButton.OK, MessageBoxImage.Error);
+            }
         }
     }
 }

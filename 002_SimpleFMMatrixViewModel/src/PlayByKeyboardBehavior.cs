@@ -1,3 +1,4 @@
+using System.Collections.Generic;
 using System.Windows;
 using System.Windows.Input;
 using System.Windows.Interactivity;
@@ -14,6 +15,9 @@ namespace SimpleFMMatrix.ViewModel {
             get { return (FMMatrixVM)GetValue(MatrixVMProperty); }
             set { SetValue(MatrixVMProperty, value); }
         }
+
+        // The note each held key started, so that its release ends that note whatever Shift does.
+        private readonly Dictionary<Key, int> heldNotes = new Dictionary<Key, int>();
 
         private int MapKeyboard(Key key) {
             switch (key) {
@@ -76,16 +80,16 @@ namespace SimpleFMMatrix.ViewModel {
 
             this.AssociatedObject.KeyDown += (s, e) => {
                 int midinumber = KeyToMidiNumber(e.Key);
-                if (midinumber < 0) return;
+                if (midinumber < 0 || heldNotes.ContainsKey(e.Key)) return;
+                heldNotes[e.Key] = midinumber;
                 // PianoKeys starts at MIDI 21, so the number minus 21 is the index. Key repeat
-                // sets true again, which is ignored once the note is playing.
+                // returns above, while the note is playing.
                 MatrixVM.PianoKeys[midinumber - 21].IsPressed = true;
             };
             this.AssociatedObject.KeyUp += (s, e) => {
-                int midinumber = KeyToMidiNumber(e.Key);
-                if (midinumber < 0) return;
-                // The note number is computed from the modifiers at release time, so changing
-                // Shift while a key is held releases a different key.
+                int midinumber;
+                if (!heldNotes.TryGetValue(e.Key, out midinumber)) return;
+                heldNotes.Remove(e.Key);
                 MatrixVM.PianoKeys[midinumber - 21].IsPressed = false;
             };
         }
