@@ -11,11 +11,11 @@ namespace SimpleFMMatrix.DataStructures
         public EnvelopePhase Attack { get { return this.attack; } }
         public EnvelopePhase Decay { get { return this.decay; } }
         public EnvelopePhase Release { get { return this.release; } }
-        internal double ae;
+        internal double keyOnLevel;
         public double KeyOnLevel
         {
-            get { return this.ae; }
-            set { this.ae = value; }
+            get { return this.keyOnLevel; }
+            set { this.keyOnLevel = value; }
         }
 
         /// <summary>
@@ -23,7 +23,7 @@ namespace SimpleFMMatrix.DataStructures
         /// </summary>
         public bool IsReleased(double t)
         {
-            return t > this.release.ac;
+            return t > this.release.duration;
         }
     }
 }

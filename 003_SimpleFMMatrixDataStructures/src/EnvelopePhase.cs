@@ -5,25 +5,25 @@ namespace SimpleFMMatrix.DataStructures
     [Serializable]
     public class EnvelopePhase
     {
-        internal double ab;
+        internal double slope;
         public double Slope
         {
-            get { return this.ab; }
-            set { this.ab = value; }
+            get { return this.slope; }
+            set { this.slope = value; }
         }
 
-        internal double ac;
+        internal double duration;
         public double Duration
         {
-            get { return this.ac; }
-            set { this.ac = value; }
+            get { return this.duration; }
+            set { this.duration = value; }
         }
 
-        internal double ad;
+        internal double endLevel;
         public double EndLevel
         {
-            get { return this.ad; }
-            set { this.ad = value; }
+            get { return this.endLevel; }
+            set { this.endLevel = value; }
         }
 
         /// <summary>
@@ -32,9 +32,9 @@ namespace SimpleFMMatrix.DataStructures
         /// </summary>
         public double AmplitudeAt(double startlevel, double t)
         {
-            var c = Math.Pow(2, Math.Abs(this.ab));
+            var c = Math.Pow(2, Math.Abs(this.slope));
             double e;
-            var h = this.ac;
+            var h = this.duration;
 
             double i;
             // A zero or negative Duration yields progress 0, so the phase stays at startlevel.
@@ -48,7 +48,7 @@ namespace SimpleFMMatrix.DataStructures
             }
 
             e = i;
-            h = this.ab;
+            h = this.slope;
 
             double n;
             // Positive slopes start slow and end fast; negative slopes mirror that curve. Example:
@@ -62,7 +62,7 @@ namespace SimpleFMMatrix.DataStructures
                 n = 1 - Math.Pow(1 - e, c);
             }
 
-            return (n * (this.ad - startlevel)) + startlevel;
+            return (n * (this.endLevel - startlevel)) + startlevel;
         }
     }
 }

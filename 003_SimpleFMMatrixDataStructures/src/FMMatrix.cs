@@ -30,14 +30,14 @@ namespace SimpleFMMatrix.DataStructures
                 this.operators[i] = new Operator
                 {
                     index = i,
-                    af = 1,
-                    ag = 0,
+                    ratio = 1,
+                    offset = 0,
                     envelope = new Envelope
                     {
-                        ae = 0,
-                        attack = new EnvelopePhase { ab = 0, ac = 1 / 512.0, ad = 1 },
-                        decay = new EnvelopePhase { ab = 0, ac = 1, ad = 0.5 },
-                        release = new EnvelopePhase { ab = 0, ac = 1, ad = 0 }
+                        keyOnLevel = 0,
+                        attack = new EnvelopePhase { slope = 0, duration = 1 / 512.0, endLevel = 1 },
+                        decay = new EnvelopePhase { slope = 0, duration = 1, endLevel = 0.5 },
+                        release = new EnvelopePhase { slope = 0, duration = 1, endLevel = 0 }
                     }
                 };
             }

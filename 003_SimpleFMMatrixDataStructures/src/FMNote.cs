@@ -11,7 +11,7 @@ namespace SimpleFMMatrix.DataStructures
         internal double[] lastX;
         internal double[] keyUpLevels;
         internal double t;
-        internal double at;
+        internal double envelopeTime;
         internal bool releasePhase;
         internal bool noteEnded;
 
@@ -34,7 +34,7 @@ namespace SimpleFMMatrix.DataStructures
             double t;
             if (this.releasePhase)
             {
-                t = this.at;
+                t = this.envelopeTime;
 
                 if (t < 0)
                 {
@@ -42,7 +42,7 @@ namespace SimpleFMMatrix.DataStructures
                 }
 
                 // Past the release duration the operator is silent.
-                if (t <= envelope.release.ac)
+                if (t <= envelope.release.duration)
                 {
                     return envelope.release.AmplitudeAt(keyUpLevels[i], t);
                 }
@@ -50,20 +50,20 @@ namespace SimpleFMMatrix.DataStructures
                 return 0;
             }
 
-            t = this.at;
-            if (t >= envelope.attack.ac + envelope.decay.ac)
+            t = this.envelopeTime;
+            if (t >= envelope.attack.duration + envelope.decay.duration)
             {
-                return envelope.decay.ad;
+                return envelope.decay.endLevel;
             }
 
-            if (t >= envelope.attack.ac)
+            if (t >= envelope.attack.duration)
             {
-                return envelope.decay.AmplitudeAt(envelope.attack.ad, t - envelope.attack.ac);
+                return envelope.decay.AmplitudeAt(envelope.attack.endLevel, t - envelope.attack.duration);
             }
 
             if (t >= 0)
             {
-                return envelope.attack.AmplitudeAt(envelope.ae, t);
+                return envelope.attack.AmplitudeAt(envelope.keyOnLevel, t);
             }
 
             return 0;
@@ -83,7 +83,7 @@ namespace SimpleFMMatrix.DataStructures
                 }
 
                 this.releasePhase = true;
-                this.at = 0;
+                this.envelopeTime = 0;
             }
         }
 
@@ -110,10 +110,10 @@ namespace SimpleFMMatrix.DataStructures
                 var envelopeval = this.GetEnvelopeValue(o);
 
                 // The note ends only when every operator is past its release.
-                var opennoteended = (this.releasePhase && (at > this.matrix.Operators[o].envelope.release.ac));
+                var opennoteended = (this.releasePhase && (envelopeTime > this.matrix.Operators[o].envelope.release.duration));
 
                 var f =
-                    Math.Max((this.matrix.Operators[o].af*f0) + this.matrix.Operators[o].ag,
+                    Math.Max((this.matrix.Operators[o].ratio*f0) + this.matrix.Operators[o].offset,
                         // Ratio and Offset could be negative, and its supported; however
                         0);
                 // frequency can't be negative, though its value doesn't matter if the gradient is zero.
@@ -134,10 +134,10 @@ namespace SimpleFMMatrix.DataStructures
             const int FRAMERATE = 44100;
             const double INV_FRAMERATE = ((double) 1)/FRAMERATE;
 
-            // t drives oscillator phase and never resets; at is envelope time and resets to zero
+            // t drives oscillator phase and never resets; envelopeTime resets to zero
             // on Release.
             t += INV_FRAMERATE;
-            at += INV_FRAMERATE;
+            envelopeTime += INV_FRAMERATE;
 
             noteEnded = noteended;
 

@@ -15,18 +15,18 @@ namespace SimpleFMMatrix.DataStructures
             this.intervalcount = intervalcount;
         }
 
-        internal double z;
+        internal double minT;
         public double MinT
         {
-            get { return this.z; }
-            set { this.z = value; }
+            get { return this.minT; }
+            set { this.minT = value; }
         }
 
-        internal double aa;
+        internal double maxT;
         public double MaxT
         {
-            get { return this.aa; }
-            set { this.aa = value; }
+            get { return this.maxT; }
+            set { this.maxT = value; }
         }
 
         /// <summary>
@@ -61,19 +61,19 @@ namespace SimpleFMMatrix.DataStructures
         /// </summary>
         public double LookUp(double t)
         {
-            if (t >= this.aa)
+            if (t >= this.maxT)
             {
                 return this.table[this.intervalcount];
             }
 
-            if (t <= this.z)
+            if (t <= this.minT)
             {
                 return this.table[0];
             }
 
             // Fractional index into the table. Example: MinT 0, MaxT 10, intervalcount 5 gives t =
             // 3 → 1.5, blending entries 1 and 2 equally.
-            var c = (t - this.z) / ((this.aa - this.z) / this.intervalcount);
+            var c = (t - this.minT) / ((this.maxT - this.minT) / this.intervalcount);
             var e = Math.Floor(c);
             var h = Math.Ceiling(c);
 

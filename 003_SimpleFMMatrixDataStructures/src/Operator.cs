@@ -10,21 +10,21 @@ namespace SimpleFMMatrix.DataStructures
         internal Envelope envelope;
         public Envelope Envelope { get { return this.envelope; } }
 
-        internal double af;
+        internal double ratio;
         /// <summary>
         /// Multiplies the note's base frequency; Offset is then added in Hz.
         /// </summary>
         public double Ratio
         {
-            get { return this.af; }
-            set { this.af = value; }
+            get { return this.ratio; }
+            set { this.ratio = value; }
         }
 
-        internal double ag;
+        internal double offset;
         public double Offset
         {
-            get { return this.ag; }
-            set { this.ag = value; }
+            get { return this.offset; }
+            set { this.offset = value; }
         }
     }
 }
