@@ -32,37 +32,32 @@ namespace SimpleFMMatrix.DataStructures
         /// </summary>
         public double AmplitudeAt(double startlevel, double t)
         {
-            var c = Math.Pow(2, Math.Abs(this.slope));
-            double e;
-            var h = this.duration;
+            var exponent = Math.Pow(2, Math.Abs(this.slope));
 
-            double i;
+            double progress;
             // A zero or negative Duration yields progress 0, so the phase stays at startlevel.
-            if (h <= 0)
+            if (this.duration <= 0)
             {
-                i = 0;
+                progress = 0;
             }
             else
             {
-                i = t / h;
+                progress = t / this.duration;
             }
 
-            e = i;
-            h = this.slope;
-
-            double n;
+            double curve;
             // Positive slopes start slow and end fast; negative slopes mirror that curve. Example:
             // slope 1, t/Duration 0.5 gives 0.25 or 0.75.
-            if (h >= 0)
+            if (this.slope >= 0)
             {
-                n = Math.Pow(e, c);
+                curve = Math.Pow(progress, exponent);
             }
             else
             {
-                n = 1 - Math.Pow(1 - e, c);
+                curve = 1 - Math.Pow(1 - progress, exponent);
             }
 
-            return (n * (this.endLevel - startlevel)) + startlevel;
+            return (curve * (this.endLevel - startlevel)) + startlevel;
         }
     }
 }

@@ -73,8 +73,8 @@ namespace SimpleFMMatrix.DataStructures
             const int FRAMERATE = 44100;
             const int SAMPLES_PER_PERIOD = 128;
             // 44100/128 Hz makes one period span 128 samples, so 256 samples show two periods.
-            var c = new FMWaveFormVisualizer(FRAMERATE/((double) SAMPLES_PER_PERIOD), this);
-            return c.GetSamples(256);
+            var visualizer = new FMWaveFormVisualizer(FRAMERATE/((double) SAMPLES_PER_PERIOD), this);
+            return visualizer.GetSamples(256);
         }
 
         public double[] PreviewSpectrum()
@@ -85,19 +85,19 @@ namespace SimpleFMMatrix.DataStructures
 
             // 16/512 × 44100 Hz puts exactly 16 periods in 512 samples, so the fundamental falls
             // on FFT bin 16.
-            var c = new FMWaveFormVisualizer(NUM_OCCURENCES/SAMPLE_TIME*FRAMERATE, this);
+            var visualizer = new FMWaveFormVisualizer(NUM_OCCURENCES/SAMPLE_TIME*FRAMERATE, this);
 
             // The first block is discarded so the attack transient stays out of the analysed
             // block.
-            c.GetSamples(512);
-            var h = c.GetSamples(512);
+            visualizer.GetSamples(SAMPLE_TIME);
+            var samples = visualizer.GetSamples(SAMPLE_TIME);
 
-            var i =
+            var spectrum =
                 ArrayModule.OfSeq(
                     SeqModule.Map(FSharpFunc<double, System.Numerics.Complex>.FromConverter(
-                        v0 => new System.Numerics.Complex(v0, ((double) 0))), h));
+                        v0 => new System.Numerics.Complex(v0, 0)), samples));
 
-            Fourier.Radix2Forward(i, FourierOptions.Default);
+            Fourier.Radix2Forward(spectrum, FourierOptions.Default);
 
             // Skips the DC bin and keeps 256 bins, half of the 512-point transform.
             return
@@ -105,7 +105,7 @@ namespace SimpleFMMatrix.DataStructures
                     SeqModule.Map(FSharpFunc<System.Numerics.Complex, double>.FromConverter(
                         c0 => Math.Sqrt(c0.Magnitude/NUM_OCCURENCES)
                         ),
-                        SeqModule.Take(256, SeqModule.Skip(1, SeqModule.OfArray(i)))));
+                        SeqModule.Take(256, SeqModule.Skip(1, SeqModule.OfArray(spectrum)))));
         }
     }
 }

@@ -31,39 +31,35 @@ namespace SimpleFMMatrix.DataStructures
         public virtual double GetEnvelopeValue(int i)
         {
             var envelope = matrix.Operators[i].envelope;
-            double t;
             if (this.releasePhase)
             {
-                t = this.envelopeTime;
-
-                if (t < 0)
+                if (this.envelopeTime < 0)
                 {
                     return 0;
                 }
 
                 // Past the release duration the operator is silent.
-                if (t <= envelope.release.duration)
+                if (this.envelopeTime <= envelope.release.duration)
                 {
-                    return envelope.release.AmplitudeAt(keyUpLevels[i], t);
+                    return envelope.release.AmplitudeAt(keyUpLevels[i], this.envelopeTime);
                 }
 
                 return 0;
             }
 
-            t = this.envelopeTime;
-            if (t >= envelope.attack.duration + envelope.decay.duration)
+            if (this.envelopeTime >= envelope.attack.duration + envelope.decay.duration)
             {
                 return envelope.decay.endLevel;
             }
 
-            if (t >= envelope.attack.duration)
+            if (this.envelopeTime >= envelope.attack.duration)
             {
-                return envelope.decay.AmplitudeAt(envelope.attack.endLevel, t - envelope.attack.duration);
+                return envelope.decay.AmplitudeAt(envelope.attack.endLevel, this.envelopeTime - envelope.attack.duration);
             }
 
-            if (t >= 0)
+            if (this.envelopeTime >= 0)
             {
-                return envelope.attack.AmplitudeAt(envelope.keyOnLevel, t);
+                return envelope.attack.AmplitudeAt(envelope.keyOnLevel, this.envelopeTime);
             }
 
             return 0;
@@ -110,7 +106,7 @@ namespace SimpleFMMatrix.DataStructures
                 var envelopeval = this.GetEnvelopeValue(o);
 
                 // The note ends only when every operator is past its release.
-                var opennoteended = (this.releasePhase && (envelopeTime > this.matrix.Operators[o].envelope.release.duration));
+                var operatorEnded = (this.releasePhase && (envelopeTime > this.matrix.Operators[o].envelope.release.duration));
 
                 var f =
                     Math.Max((this.matrix.Operators[o].ratio*f0) + this.matrix.Operators[o].offset,
@@ -126,13 +122,13 @@ namespace SimpleFMMatrix.DataStructures
                 var os = (outScale*outScale);
 
                 lastX[o] = lastX0;
-                noteended = (noteended && opennoteended);
+                noteended = (noteended && operatorEnded);
 
                 sum += lastX0*os*velocity;
             }
 
             const int FRAMERATE = 44100;
-            const double INV_FRAMERATE = ((double) 1)/FRAMERATE;
+            const double INV_FRAMERATE = 1.0/FRAMERATE;
 
             // t drives oscillator phase and never resets; envelopeTime resets to zero
             // on Release.

@@ -26,13 +26,13 @@ namespace SimpleFMMatrix.DataStructures
         /// </summary>
         public FMNote Play(double f0)
         {
-            var c = new FMNote(this.matrix, f0, 1);
+            var note = new FMNote(this.matrix, f0, 1);
             lock (this.notes)
             {
-                this.notes.Add(c);
+                this.notes.Add(note);
             }
 
-            return c;
+            return note;
         }
 
         public IEnumerable<FMNote> AllNotes

@@ -21,9 +21,9 @@ namespace SimpleFMMatrix.DataStructures
             /// </summary>
             public int Read(byte[] buffer, int offset, int count)
             {
-                var c = new float[count / 4];
-                this.Read(c, 0, c.Length);
-                Buffer.BlockCopy(c, 0, buffer, offset, c.Length * 4);
+                var floats = new float[count / 4];
+                this.Read(floats, 0, floats.Length);
+                Buffer.BlockCopy(floats, 0, buffer, offset, floats.Length * 4);
                 return count;
             }
 

@@ -35,24 +35,20 @@ namespace SimpleFMMatrix.DataStructures
         /// </summary>
         public void Update(FSharpFunc<int, double> x)
         {
-            var t = this;
-            var c = this.intervalcount + 1;
+            var count = this.intervalcount + 1;
 
-            if (c < 0)
+            if (count < 0)
             {
                 throw new ArgumentException(LanguagePrimitives.ErrorStrings.InputMustBeNonNegativeString, "count");
             }
 
-            var e = new double[c];
-            var h = t;
-
-            var i = c - 1;
-            for (var n = 0; n <= i; n = n + 1)
+            var table = new double[count];
+            for (var n = 0; n < count; n++)
             {
-                e[n] = x.Invoke(n);
+                table[n] = x.Invoke(n);
             }
 
-            h.table = e;
+            this.table = table;
         }
 
         /// <summary>
@@ -73,17 +69,17 @@ namespace SimpleFMMatrix.DataStructures
 
             // Fractional index into the table. Example: MinT 0, MaxT 10, intervalcount 5 gives t =
             // 3 → 1.5, blending entries 1 and 2 equally.
-            var c = (t - this.minT) / ((this.maxT - this.minT) / this.intervalcount);
-            var e = Math.Floor(c);
-            var h = Math.Ceiling(c);
+            var index = (t - this.minT) / ((this.maxT - this.minT) / this.intervalcount);
+            var lower = Math.Floor(index);
+            var upper = Math.Ceiling(index);
 
             // On an exact grid point both weights would be zero, so return the entry directly.
-            if (e == h)
+            if (lower == upper)
             {
-                return this.table[(int) e];
+                return this.table[(int) lower];
             }
 
-            return ((h - c) * this.table[(int) e]) + ((c - e) * this.table[(int) h]);
+            return ((upper - index) * this.table[(int) lower]) + ((index - lower) * this.table[(int) upper]);
         }
     }
 }

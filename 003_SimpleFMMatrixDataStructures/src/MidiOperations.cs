@@ -107,13 +107,13 @@ public static partial class MidiOperations
 
     public static void ConvertAndWriteToWave(MIDI midi, FMMatrix matrix, string outpath)
     {
-        var r = Flatten(midi, matrix);
-        var outevents = r.Item1;
-        var ndx = r.Item2;
+        var flattened = Flatten(midi, matrix);
+        var outevents = flattened.Item1;
+        var lastSample = flattened.Item2;
 
         var waveFormat = WaveFormat.CreateIeeeFloatWaveFormat(44100, 1);
 
-        var intermediateFile = new WaveFileWriter(outpath, waveFormat);
+        var waveFile = new WaveFileWriter(outpath, waveFormat);
 
         // The output is rendered in blocks of 4096 samples; each lock guards one slot of the
         // shared cache.
@@ -130,11 +130,11 @@ public static partial class MidiOperations
 
         while ((i < outevents.Count) || (cachedNotes.Count > 0))
         {
-            var c = currSampleCache;
-            var n = c + CACHE_SIZE;
+            var blockStart = currSampleCache;
+            var blockEnd = blockStart + CACHE_SIZE;
             // Assumes outevents is sorted by NoteOnSample; a note joins the first block whose end
             // passes its start.
-            while (i < outevents.Count && outevents[i].NoteOnSample < n)
+            while (i < outevents.Count && outevents[i].NoteOnSample < blockEnd)
             {
                 cachedNotes.Add(outevents[i]);
                 i++;
@@ -151,31 +151,31 @@ public static partial class MidiOperations
                     ExtraTopLevelOperators.DefaultAsyncBuilder.Delay(
                         FSharpFunc<Unit, FSharpAsync<Unit>>.FromConverter(unitVar =>
                         {
-                            n0.ReadMonoFloats(cache, locks, CACHE_SIZE, c);
+                            n0.ReadMonoFloats(cache, locks, CACHE_SIZE, blockStart);
                             return ExtraTopLevelOperators.DefaultAsyncBuilder.Zero();
                         }))),
                 cachedNotes);
 
             // Notes render in parallel into the same cache, which is why per-slot locks are passed
             // along.
-            var amonotorun = FSharpAsync.Parallel(toRead);
+            var renderBlock = FSharpAsync.Parallel(toRead);
 
-            FSharpAsync.RunSynchronously(amonotorun, null, null);
+            FSharpAsync.RunSynchronously(renderBlock, null, null);
 
             // Finished notes are dropped only after the whole block is rendered.
             cachedNotes.RemoveAll(obj => obj.noteEnded);
 
-            intermediateFile.WriteSamples(cache, 0, CACHE_SIZE);
-            currSampleCache = n;
+            waveFile.WriteSamples(cache, 0, CACHE_SIZE);
+            currSampleCache = blockEnd;
 
             // Progress is printed every ten blocks (40960 samples).
             if ((currSampleCache%(CACHE_SIZE*10)) == 0)
             {
-                Console.WriteLine(currSampleCache + " / " + ndx);
+                Console.WriteLine(currSampleCache + " / " + lastSample);
             }
         }
 
-        intermediateFile.Close();
+        waveFile.Close();
 
         Console.WriteLine("Done.");
     }
