@@ -61,7 +61,7 @@ Public Class EnvelopePointLevel : Inherits Thumb
         ' The two star lengths split a grid so the point sits at fraction Value from the bottom.
         ' Value 0.25 gives 0.75* above and 0.25* below.
         UpperLength = New GridLength(1.0 - newValue, GridUnitType.Star)
-        LowerLength = New GridLength(newValue - 0, GridUnitType.Star)
+        LowerLength = New GridLength(newValue, GridUnitType.Star)
     End Sub
 
     Private origValue As Double
@@ -72,11 +72,11 @@ Public Class EnvelopePointLevel : Inherits Thumb
         DefaultStyleKeyProperty.OverrideMetadata(GetType(EnvelopePointLevel), New FrameworkPropertyMetadata(GetType(EnvelopePointLevel)))
     End Sub
 
-    Private Sub EnvelopePhaseDuration_DragStarted(ByVal sender As Object, ByVal e As DragStartedEventArgs) Handles Me.DragStarted
+    Private Sub EnvelopePointLevel_DragStarted(ByVal sender As Object, ByVal e As DragStartedEventArgs) Handles Me.DragStarted
         Me.origValue = Me.Value
     End Sub
 
-    Private Sub EnvelopePhaseDuration_DragDelta(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragDeltaEventArgs) Handles Me.DragDelta
+    Private Sub EnvelopePointLevel_DragDelta(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragDeltaEventArgs) Handles Me.DragDelta
         ' Negated because Y grows downward, so dragging up raises the level, and the thumb's full
         ' height spans the whole range. Example: height 200, start 0.5, dragged up 50 px gives
         ' 0.75.

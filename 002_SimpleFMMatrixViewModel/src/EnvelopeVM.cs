@@ -52,7 +52,7 @@ namespace SimpleFMMatrix.ViewModel {
                 // points in all.
                 const int n = 64;
                 for (int i = 1; i <= n; i++) {
-                    var time = (double)i * phase.Duration / n;
+                    var time = i * phase.Duration / n;
                     var amp = phase.AmplitudeAt(start, time);
                     var pos = calcpos(time, amp);
                     ctx.LineTo(pos, true, false);

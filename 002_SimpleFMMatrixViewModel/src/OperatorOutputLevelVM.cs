@@ -12,7 +12,7 @@ namespace SimpleFMMatrix.ViewModel
         /// </summary>
         internal
         OperatorOutputLevelVM(FMMatrix matrix, int i, Action updatePreview)
-            : base((int)matrix.OutputLevels[i], (o, n) => { matrix.OutputLevels[i] = n; updatePreview(); })
+            : base(matrix.OutputLevels[i], (o, n) => { matrix.OutputLevels[i] = n; updatePreview(); })
         { }
     }
 }
